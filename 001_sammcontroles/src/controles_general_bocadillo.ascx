@@ -1,0 +1,1 @@
+<%@ Control Language="VB" Inherits="samm_controles.controles_general_bocadillo" %>

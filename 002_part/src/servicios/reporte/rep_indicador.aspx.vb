@@ -38,7 +38,7 @@ Partial Class servicios_reporte_rep_indicador
 
         Dim a_str_rutadocumentos As String = samm_logica.Aplicacion.f_str_parametroGeneral(samm_logica.enu_config.rutadocumentos.ToString, "general", a_str_empresaActual)
         Dim t_str_resultado As String = ""
-        Dim t_str_nombre As String = samcore.Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "firma") & "_" & Now.ToString("ddMMyyyyhhmm") & ".pdf"
+        Dim t_str_nombre As String = samcore.Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "firma") & "_" & Now.ToString("ddMMyyyyHHmmssfff") & ".pdf"
 
         t_byt_bytes = samm_web.web.f_by_reporte(p_int_id, a_dic_keyParametros("r"), a_int_idUsuarioActual, a_str_empresaActual)
 

@@ -66,7 +66,7 @@ Partial Class servicios_reporte_rep_indicador
             Dim t_str_ubicacion As String = Path.Combine(t_str_carpeta, t_str_nombre)
 
             fs = New FileStream(t_str_ubicacion, FileMode.Create)
-            fs.Write(t_byt_bytes, 0, Convert.ToInt32(t_byt_bytes.Length))
+            fs.Write(t_byt_bytes, 0, t_byt_bytes.Length)
             fs.Close()
         End If
         Return t_str_resultado
@@ -194,11 +194,11 @@ Partial Class servicios_reporte_rep_indicador
     Public Sub sub_generarParametrosURL()
         m_str_parametroDesencriptadoEval = t_obj_criptografia.f_str_decriptar(m_str_parametroEncriptadoEval, "")
         'se generan el diccionario
-        Dim arrParametros() As String = m_str_parametroDesencriptadoEval.Split(New Char() {CChar("&")})
+        Dim arrParametros() As String = m_str_parametroDesencriptadoEval.Split(New Char() {"&"c})
         Dim t_dic_keyParametros As New Dictionary(Of String, String)
         For Each str_parametro As String In arrParametros
             If str_parametro.Contains("=") Then
-                t_dic_keyParametros.Add(str_parametro.Split(New Char() {CChar("=")})(0), str_parametro.Split(New Char() {CChar("=")})(1))
+                t_dic_keyParametros.Add(str_parametro.Split(New Char() {"="c})(0), str_parametro.Split(New Char() {"="c})(1))
             End If
         Next
         a_dic_keyParametros = t_dic_keyParametros

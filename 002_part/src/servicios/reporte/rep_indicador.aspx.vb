@@ -188,7 +188,7 @@ Partial Class servicios_reporte_rep_indicador
         If t_obj_criptografia Is Nothing Then
             t_obj_criptografia = FabricaCriptografia.f_obj_obtenerCriptografia
         End If
-        If s_validarEncriptado(m_str_parametroEncriptadoEval) Then sub_generarParametrosURL()
+        If f_bol_validarEncriptado(m_str_parametroEncriptadoEval) Then sub_generarParametrosURL()
     End Sub
 
     Public Sub sub_generarParametrosURL()
@@ -206,7 +206,7 @@ Partial Class servicios_reporte_rep_indicador
         ort_firmarReporte1.a_dic_keyParametros = t_dic_keyParametros
     End Sub
 
-    Public Function s_validarEncriptado(ByVal text As String) As Boolean
+    Public Function f_bol_validarEncriptado(ByVal text As String) As Boolean
         Try
             t_obj_criptografia.f_str_decriptar(text, "")
         Catch ex As Exception

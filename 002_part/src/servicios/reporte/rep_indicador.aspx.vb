@@ -13,7 +13,7 @@ Partial Class servicios_reporte_rep_indicador
 
     Private m_str_parametroEncriptadoEval As String
     Private m_str_parametroDesencriptadoEval As String
-    Private t_obj_criptografia As ICriptografia = FabricaCriptografia.f_obj_obtenerCriptografia
+    Private m_obj_criptografia As ICriptografia = FabricaCriptografia.f_obj_obtenerCriptografia
 
     Public Property a_dic_keyParametros() As Dictionary(Of String, String)
         Get
@@ -185,14 +185,14 @@ Partial Class servicios_reporte_rep_indicador
     End Function
 
     Public Sub sub_desencriptarURL()
-        If t_obj_criptografia Is Nothing Then
-            t_obj_criptografia = FabricaCriptografia.f_obj_obtenerCriptografia
+        If m_obj_criptografia Is Nothing Then
+            m_obj_criptografia = FabricaCriptografia.f_obj_obtenerCriptografia
         End If
         If f_bol_validarEncriptado(m_str_parametroEncriptadoEval) Then sub_generarParametrosURL()
     End Sub
 
     Public Sub sub_generarParametrosURL()
-        m_str_parametroDesencriptadoEval = t_obj_criptografia.f_str_decriptar(m_str_parametroEncriptadoEval, "")
+        m_str_parametroDesencriptadoEval = m_obj_criptografia.f_str_decriptar(m_str_parametroEncriptadoEval, "")
         'se generan el diccionario
         Dim arrParametros() As String = m_str_parametroDesencriptadoEval.Split(New Char() {"&"c})
         Dim t_dic_keyParametros As New Dictionary(Of String, String)
@@ -208,7 +208,7 @@ Partial Class servicios_reporte_rep_indicador
 
     Public Function f_bol_validarEncriptado(ByVal text As String) As Boolean
         Try
-            t_obj_criptografia.f_str_decriptar(text, "")
+            m_obj_criptografia.f_str_decriptar(text, "")
         Catch ex As Exception
             Return False
         End Try
